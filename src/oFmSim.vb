@@ -202,7 +202,7 @@ Friend Class oFmSim
         umSim.rShrTopY = cMaxOpening
 
 
-        umSim.rShrTopY = cBotStop
+        umSim.rShrBotY = cBotStop
         rOpening = cMaxOpening - cBotStop
 
         'Transfer Table position and speed
