@@ -24,11 +24,12 @@ Module mmLib
         PutRec(csSimFile, uSim)
     End Sub
 
-    ' Before the image's file is written, the record is left as it is.
+    ' Before the image's file holds a whole record, the record is left as it is.
     Public Sub GetRec(ByVal sFile As String, ByRef uRec As ValueType)
         Dim iFile As Integer
         sFile = System.IO.Path.Combine(smFolder, sFile)
         If Not System.IO.File.Exists(sFile) Then Exit Sub
+        If FileLen(sFile) < Len(uRec) Then Exit Sub
         iFile = FreeFile()
         FileOpen(iFile, sFile, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
         Try

@@ -77,6 +77,16 @@ Public Class SimTests
     End Sub
 
     <Fact>
+    Public Sub PlcImageNotYetWholeIsNotRead()
+        SetPlc(100, 2)
+        Tick()
+        ' The PLC has created its file but not yet written the record.
+        IO.File.WriteAllBytes(IO.Path.Combine(msFolder, mmLib.csPlcFile), New Byte(5) {})
+        Tick()
+        Assert.Equal("100", moForm.oLbTabSpdRef.Text.Trim())
+    End Sub
+
+    <Fact>
     Public Sub TableSpeedRampsAndMovesTheBody()
         SetPlc(100, 0)
         Tick(2)
