@@ -5,7 +5,7 @@ Module Plc
 
     Function Main(ByVal asArg() As String) As Integer
         Dim umPlc As oMdDic.utPlc
-        Dim umSim As oMdDic.utSim
+        Dim umSim As New oMdDic.utSim
 
         If UBound(asArg) <> 5 Then
             Console.Error.WriteLine("usage: Plc FOLDER TABSPDREF SHRSPDREF HCV001 HCV002 HCV003")
