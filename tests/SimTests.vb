@@ -179,20 +179,21 @@ Public Class SimTests
         mmLib.SetSim(uSet)
         SetPlc(0, 0, b001:=True)
         Tick()
-        Assert.Equal({20.0!, 3.5!}, {Image().rShrTopY, Image().rShrBotY})
         uSet = Image()
+        Assert.Equal({20.0!, 3.5!}, {uSet.rShrTopY, uSet.rShrBotY})
         uSet.rShrBotY = 2
         mmLib.SetSim(uSet)
         SetPlc(0, 0, b002:=True, b003:=True)
         Tick()
-        Assert.Equal({18.5!, 2.0!}, {Image().rShrTopY, Image().rShrBotY})
-        ' The bottom knife never goes below its stop.
         uSet = Image()
+        Assert.Equal({18.5!, 2.0!}, {uSet.rShrTopY, uSet.rShrBotY})
+        ' The bottom knife never goes below its stop.
         uSet.rShrTopY = 10
         mmLib.SetSim(uSet)
         SetPlc(0, 0, b001:=True)
         Tick()
-        Assert.Equal({16.0!, -0.5!}, {Image().rShrTopY, Image().rShrBotY})
+        uSet = Image()
+        Assert.Equal({16.0!, -0.5!}, {uSet.rShrTopY, uSet.rShrBotY})
     End Sub
 
     ' The crank at pi with the knives closed: the gap first closes on the next tick.
