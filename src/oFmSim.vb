@@ -187,6 +187,7 @@ Friend Class oFmSim
         cCrankRad = 9.5
         cMaxOpening = 16
         cBotStop = -0.5
+        cSlowDown = 10
 
         'Photocell locations
         cXPc(1) = -125.0
@@ -365,8 +366,8 @@ Friend Class oFmSim
         End If
         If (Not bA And bB And Not bC) Then
             If umSim.rShrBotY > cBotStop Then
-                ' The bottom knife steps down by rmTic * cSlowDown each tick until it reaches
-                ' cBotStop.
+                ' The bottom knife steps down by rmTic * cSlowDown (0.33) each tick until it
+                ' reaches cBotStop.
                 umSim.rShrBotY = umSim.rShrBotY - (rmTic * cSlowDown)
             Else
                 umSim.rShrBotY = cBotStop

@@ -187,6 +187,12 @@ Public Class SimTests
         Tick()
         uSet = Image()
         Assert.Equal({18.5!, 2.0!}, {uSet.rShrTopY, uSet.rShrBotY})
+        ' Valve 002 alone lowers the bottom knife 0.33 a tick, the top following it.
+        SetPlc(0, 0, b002:=True)
+        Tick()
+        uSet = Image()
+        Assert.Equal(1.67!, uSet.rShrBotY, 3)
+        Assert.Equal(18.17!, uSet.rShrTopY, 3)
         ' The bottom knife never goes below its stop.
         uSet.rShrTopY = 10
         mmLib.SetSim(uSet)
