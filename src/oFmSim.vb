@@ -89,9 +89,9 @@ Friend Class oFmSim
     Private blSeverReq As Short
     Private blSever As Short
     Private rOpening As Single
-    Private bB As Short
-    Private bA As Short
-    Private bC As Short
+    Private bHcv002 As Short
+    Private bHcv001 As Short
+    Private bHcv003 As Short
     Private cSlowDown As Single
     Private bHead As Short
 
@@ -351,20 +351,20 @@ Friend Class oFmSim
         rOpening = cMaxOpening - cBotStop - (cCrankRad * (1 - System.Math.Cos(umSim.rShrAngMea)))
 
         'Position of the shear knife
-        bA = umPlc.bShrHcv001
-        bB = umPlc.bShrHcv002
-        bC = umPlc.bShrHcv003
+        bHcv001 = umPlc.bShrHcv001
+        bHcv002 = umPlc.bShrHcv002
+        bHcv003 = umPlc.bShrHcv003
 
 
         ' Valve 001 makes the bottom knife follow the top, and 002 with 003 makes the top follow
         ' the bottom. With no valve on, the bottom rests on cBotStop.
-        If bA Then umSim.rShrBotY = umSim.rShrTopY - rOpening
-        If bB And bC Then umSim.rShrTopY = umSim.rShrBotY + rOpening
-        If (Not bA And Not bB And Not bC) Then
+        If bHcv001 Then umSim.rShrBotY = umSim.rShrTopY - rOpening
+        If bHcv002 And bHcv003 Then umSim.rShrTopY = umSim.rShrBotY + rOpening
+        If (Not bHcv001 And Not bHcv002 And Not bHcv003) Then
             umSim.rShrBotY = cBotStop
             umSim.rShrTopY = umSim.rShrBotY + rOpening
         End If
-        If (Not bA And bB And Not bC) Then
+        If (Not bHcv001 And bHcv002 And Not bHcv003) Then
             If umSim.rShrBotY > cBotStop Then
                 ' The bottom knife steps down by rmTic * cSlowDown (0.33) each tick until it
                 ' reaches cBotStop.
