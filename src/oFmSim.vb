@@ -231,43 +231,42 @@ Friend Class oFmSim
     '--------------------------------------------------------------------------------------------------------
     '                               Simulate the slab as it moves along the run in table
     Private Sub smSimSlab()
-        Static bJ As Short
-        Dim bK As Short
-        Static bL As Short
-        Static bHead As Short
-        Static rAde As Single
+        Static iPc As Short
+        Dim bClampDown As Short
+        Static bWasClamped As Short
+        Static bClamped As Short
+        Static rTabSpdStep As Single
 
         ' The speed change per tick is limited to plus or minus cRollAccRate. For a reference of
         ' 100 from rest, the measured speed rises 1.32 per tick.
-        rAde = umPlc.rTabSpdRef - umSim.rTabSpdMea
-        If (rAde > cRollAccRate) Then
-            rAde = cRollAccRate
-        ElseIf (rAde < -cRollAccRate) Then
-            rAde = -cRollAccRate
+        rTabSpdStep = umPlc.rTabSpdRef - umSim.rTabSpdMea
+        If (rTabSpdStep > cRollAccRate) Then
+            rTabSpdStep = cRollAccRate
+        ElseIf (rTabSpdStep < -cRollAccRate) Then
+            rTabSpdStep = -cRollAccRate
         End If
 
         'Move the table surface based on fwd/rev signals and update slab position
-        umSim.rTabSpdMea = umSim.rTabSpdMea + rAde
+        umSim.rTabSpdMea = umSim.rTabSpdMea + rTabSpdStep
         umSim.uBody.rLft = umSim.uBody.rLft + umSim.rTabSpdMea * rmTic
         If (umSim.uBody.rLft < -654) Then umSim.uBody.rLft = -654
         If (umSim.uBody.rLft > 354) Then umSim.uBody.rLft = 354
 
         'Check for photocell contact
-        For bJ = 1 To 4
+        For iPc = 1 To 4
             ' A photocell is set while the body spans its x position, with a margin of 1 unit on
             ' each side.
-            umSim.bShrPho(bJ) = ((umSim.uBody.rLft < (cXPc(bJ) + 1)) And ((umSim.uBody.rLft + umSim.uBody.rWid) > (cXPc(bJ) - 1)))
-        Next bJ
+            umSim.bShrPho(iPc) = ((umSim.uBody.rLft < (cXPc(iPc) + 1)) And ((umSim.uBody.rLft + umSim.uBody.rWid) > (cXPc(iPc) - 1)))
+        Next iPc
 
         'Check for slab clamp-down and platen drop
-        bL = bHead
-        ' This is the static local, not the class field of the same name. It is set while the
-        ' knife gap is less than the slab thickness, and bK is true only on the tick the gap first
-        ' closes.
-        bHead = (umSim.rShrTopY) < (umSim.rShrBotY + cgSlabThickness)
-        bK = bHead And (Not bL)
+        bWasClamped = bClamped
+        ' bClamped is set while the knife gap is less than the slab thickness, and bClampDown is
+        ' true only on the tick the gap first closes.
+        bClamped = (umSim.rShrTopY) < (umSim.rShrBotY + cgSlabThickness)
+        bClampDown = bClamped And (Not bWasClamped)
 
-        If (bK <> 0) Then
+        If (bClampDown <> 0) Then
             ' Decide if slab might become head or scrap.  The decision at each end 
             ' is made when the trailing edge of the slab passes the point where the photocell
             ' goes clear.
