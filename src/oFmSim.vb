@@ -122,7 +122,7 @@ Friend Class oFmSim
     Private Sub oPbApply_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles oPbApply.Click
         ' The data path is applied before the timer starts, so no tick reads or writes the shared
         ' state before init.
-        mmLib.init((oTxFolder.Text))
+        mmLib.init(oTxFolder.Text)
         oTm.Enabled = True
     End Sub
 
@@ -263,7 +263,7 @@ Friend Class oFmSim
         bWasClamped = bClamped
         ' bClamped is set while the knife gap is less than the slab thickness, and bClampDown is
         ' true only on the tick the gap first closes.
-        bClamped = (umSim.rShrTopY) < (umSim.rShrBotY + cgSlabThickness)
+        bClamped = umSim.rShrTopY < (umSim.rShrBotY + cgSlabThickness)
         bClampDown = bClamped And (Not bWasClamped)
 
         If (bClampDown <> 0) Then
